@@ -74,7 +74,9 @@ Module Module1
     ''' <summary>
     ''' Blocks the calling thread, and on the UI thread this freezes the form.
     ''' </summary>
-    Public Declare Sub Sleep Lib "kernel32" (ByVal dwMilliseconds As Integer)
+    Public Sub Sleep(ByVal dwMilliseconds As Integer)
+        System.Threading.Thread.Sleep(dwMilliseconds)
+    End Sub
 
     ''' <summary>
     ''' VB array bounds are inclusive, so Mux and An hold 17 elements, barray holds 101 and dTemp
@@ -86,7 +88,7 @@ Module Module1
     Public dTemp(0) As Double
 
     Public Sub Main()
-        My.Forms.Calibration.Show()
+        Application.Run(My.Forms.Calibration)
     End Sub
 
     ''' <summary>

@@ -28,9 +28,6 @@ Public Class UsbConnection
         MyBase.New()
         Me._Model = model
         Me._SerialPort = New SerialPort
-        ' A threshold of 1 raises DataReceived as soon as any byte arrives, so NewData can
-        ' fire for as little as one byte.
-        Me._SerialPort.ReceivedBytesThreshold = 1 ' Minimum # of bytes before DataReceived Event is raised.
         Me._SerialPort.ReadTimeout = 500
         Me._SerialPort.WriteTimeout = 500
         ' ReadLine and WriteLine on this port use a carriage return as the terminator.
