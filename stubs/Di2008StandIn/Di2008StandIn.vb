@@ -84,7 +84,11 @@ Module Di2008StandIn
     Private Sub WaitForUnplug()
         Console.In.ReadToEnd()
         File.Delete(link)
-        Registry.LocalMachine.DeleteSubKeyTree(SERVICE_ENUM, False)
+        ' Unplugging takes the device off the driver's list; the driver's Enum key stays.
+        Using key As RegistryKey = Registry.LocalMachine.CreateSubKey(SERVICE_ENUM)
+            key.SetValue("Count", 0)
+            key.DeleteValue("0", False)
+        End Using
         Registry.LocalMachine.DeleteSubKeyTree("SYSTEM\CurrentControlSet\Enum\" & DEVICE, False)
         Registry.LocalMachine.Flush()
         Console.WriteLine("DI-2008 stand-in unplugged")
