@@ -6,9 +6,7 @@ cd "$(dirname "$0")"
 dotnet build -v q --nologo src
 dotnet build -v q --nologo stubs/Di2008StandIn
 app=src/bin/Debug/net48
-# Mono's SerialPort sets DTR and RTS on open, which a pseudo-terminal refuses: this config makes
-# that call a no-op.
-sed '/<dllmap dll="MonoPosixHelper"/i\	<dllmap dll="MonoPosixHelper"><dllentry dll="libc.so.6" name="set_signal" target="abs"/></dllmap>' /etc/mono/config > "$app/mono.config"
+./mono-config.sh "$app/mono.config"
 # The stand-in unplugs when its standard input, fd 3 here, is closed.
 exec 3> >(exec mono stubs/Di2008StandIn/bin/Debug/net48/Di2008StandIn.exe "$app")
 standin=$!

@@ -9,9 +9,7 @@ if ! command -v mono >/dev/null || ! command -v xvfb-run >/dev/null; then
 fi
 dotnet build tests/Di808Calibration.Tests
 out=$PWD/tests/Di808Calibration.Tests/bin/Debug/net48
-# Mono's SerialPort sets DTR and RTS on open, which a pseudo-terminal refuses: this config makes
-# that call a no-op.
-sed '/<dllmap dll="MonoPosixHelper"/i\	<dllmap dll="MonoPosixHelper"><dllentry dll="libc.so.6" name="set_signal" target="abs"/></dllmap>' /etc/mono/config > "$out/mono.config"
+./mono-config.sh "$out/mono.config"
 packages=$(dotnet nuget locals global-packages --list | sed 's/^global-packages: //')
 MONO_CONFIG="$out/mono.config" timeout 600 xvfb-run -a mono "$packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe" \
     "$out/Di808Calibration.Tests.dll" -noappdomain -parallel none

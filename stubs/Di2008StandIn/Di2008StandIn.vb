@@ -154,13 +154,7 @@ Module Di2008StandIn
             If line = "initaducm 0" Then Return
             If Not line.StartsWith("aducmfirmware ") Then Continue Do
             Dim argument As String = line.Substring(14)
-            If argument = "08" Then
-                Send(New Byte() {6})
-            ElseIf AdcCommand(argument) Then
-                Send(New Byte() {6})
-            Else
-                Send(New Byte() {7})
-            End If
+            Send(New Byte() {If(argument = "08" OrElse AdcCommand(argument), CByte(6), CByte(7))})
         Loop
     End Sub
 
