@@ -20,7 +20,6 @@ Public NotInheritable Class Discovery
         Dim discovered() As IConnection
         discovered = Discovery.DiscoverUsb
         If Not (discovered Is Nothing) Then connectionlist.AddRange(discovered)
-        If Not (discovered Is Nothing) Then connectionlist.AddRange(discovered)
         Return connectionlist.ToArray
 
     End Function
@@ -34,11 +33,15 @@ Public NotInheritable Class Discovery
         Dim discoveredUsb() As IConnection
         Try
             'Discover NT SER.SYS (usbser) driver based devices
-            discoveredUsb = UsbComEnumerateRegistry(Registry.LocalMachine.OpenSubKey("SYSTEM\CurrentControlSet\Enum\"), Registry.LocalMachine.OpenSubKey("SYSTEM\CurrentControlSet\Services\usbser\Enum\"))
+            Using installed As RegistryKey = Registry.LocalMachine.OpenSubKey("SYSTEM\CurrentControlSet\Enum\"), connected As RegistryKey = Registry.LocalMachine.OpenSubKey("SYSTEM\CurrentControlSet\Services\usbser\Enum\")
+                discoveredUsb = UsbComEnumerateRegistry(installed, connected)
+            End Using
             If Not (discoveredUsb Is Nothing) Then connectionlist.AddRange(discoveredUsb)
 
             'Discover FTSER2K driver based devices
-            discoveredUsb = UsbComEnumerateRegistry(Registry.LocalMachine.OpenSubKey("SYSTEM\CurrentControlSet\Enum\"), Registry.LocalMachine.OpenSubKey("SYSTEM\CurrentControlSet\Services\FTSER2K\Enum\"))
+            Using installed As RegistryKey = Registry.LocalMachine.OpenSubKey("SYSTEM\CurrentControlSet\Enum\"), connected As RegistryKey = Registry.LocalMachine.OpenSubKey("SYSTEM\CurrentControlSet\Services\FTSER2K\Enum\")
+                discoveredUsb = UsbComEnumerateRegistry(installed, connected)
+            End Using
             If Not (discoveredUsb Is Nothing) Then connectionlist.AddRange(discoveredUsb)
 
             'Return completed list
@@ -123,12 +126,16 @@ Public NotInheritable Class Discovery
                         End Select
 
                         If Not (connection Is Nothing) Then
-                            ' A missing Device Parameters key or PortName value throws here,
-                            ' and the outer Catch then discards every instrument found so far.
-                            regKey = regKeyInstalled.OpenSubKey(device & "\Device Parameters")
-                            ' Keeps the text after the first three characters of PortName, so
-                            ' a value of COM12 yields COM12.
-                            connection.Port = "COM" & CStr(regKey.GetValue("PortName")).Substring(3)
+                            ' A missing Device Parameters key or PortName value skips this entry.
+                            Try
+                                regKey = regKeyInstalled.OpenSubKey(device & "\Device Parameters")
+                                ' Keeps the text after the first three characters of PortName, so
+                                ' a value of COM12 yields COM12.
+                                connection.Port = "COM" & CStr(regKey.GetValue("PortName")).Substring(3)
+                                regKey.Close()
+                            Catch ex As Exception
+                                Continue For
+                            End Try
                             ConnectionList.Add(connection)
                         End If
                     End If
@@ -138,7 +145,7 @@ Public NotInheritable Class Discovery
                 End If
             Next port
         Catch ex As Exception
-            ' Any failure, including an entry value that is Nothing, makes the whole scan
+            ' Any other failure, such as an entry value that is Nothing, makes the whole scan
             ' return Nothing rather than a partial list.
             UsbComEnumerateRegistry = Nothing
             Exit Function

@@ -20,8 +20,7 @@ Public Class DiscoveryTests
         End Using
     End Sub
 
-    ' Discovery opens the Enum keys with a trailing "\", and Mono keeps each key it loads under the
-    ' name it was opened by, so deleting them under that name is what the next discovery sees.
+    ' Takes the drivers' lists and the devices' keys away again.
     Private Sub Unplug()
         Registry.LocalMachine.DeleteSubKeyTree(SERVICES & "usbser\Enum\", False)
         Registry.LocalMachine.DeleteSubKeyTree(SERVICES & "FTSER2K\Enum\", False)
@@ -39,19 +38,19 @@ Public Class DiscoveryTests
             Register("FTSER2K", {"USB\VID_0683&PID_2009\G"}, {12})
             Dim found As String() = Discovery.DiscoverUsb().Select(Function(c) c.Model & " " & CType(c, UsbConnection).Port).ToArray()
             Assert.Equal({"DI-145 COM1", "DI-149 COM2", "DI-155 COM3", "DI-245 COM4", "DI-2008 COM12"}, found)
+            Assert.Equal(found.Length, Discovery.DiscoverAll().Length)
         Finally
             Unplug()
         End Try
     End Sub
 
     <Fact>
-    Public Sub MissingKeysGiveAnEmptyList()
+    Public Sub MissingKeysSkipOnlyTheirDevices()
         Unplug()
         Assert.Empty(Discovery.DiscoverUsb())
         Try
-            ' Without Device Parameters the whole scan of that driver is dropped.
             Register("usbser", {"USB\VID_0683&PID_2009\A", "USB\VID_0683&PID_2009\B"}, {1, 0})
-            Assert.Empty(Discovery.DiscoverUsb())
+            Assert.Equal({"COM1"}, Discovery.DiscoverUsb().Select(Function(c) CType(c, UsbConnection).Port).ToArray())
         Finally
             Unplug()
         End Try
