@@ -448,8 +448,8 @@ Errorhandler:
         End Try
     End Function
     ''' <summary>
-    ''' Returns 0 once the file is consumed even if lines timed out; -1 only when an exception
-    ''' escapes, such as a missing file.
+    ''' Returns 0 once the file is consumed; -1 when a line is not acknowledged within one second or
+    ''' an exception escapes, such as a missing file.
     ''' </summary>
     Private Function ProgramMicro2008(ByVal sFilename As String) As Int32
         'This function opens the .mot file and sends each S3 line (Sxxxxxx) to the instrument, waiting for an acknowledgement after each line.
@@ -527,11 +527,12 @@ Errorhandler:
                             End If
                         Loop
                         sw.Stop()
-                        ' A missing acknowledgement only shows a message; the next line is still
-                        ' sent and the function can still return 0.
-                        If sw.ElapsedMilliseconds >= 1000 Then
+                        ' A missing acknowledgement shows a message and stops the update.
+                        If bResponseReceived = False Then
                             iCommandResponse = 7
                             MsgBox("Error programming part in line# " & lineCount.ToString)
+                            sFirmwareLine.Close()
+                            Return -1
                         End If
                         ' Only S3 lines are counted; the error message shows the count before this
                         ' increment, so the first data line is reported as 0.
@@ -547,6 +548,7 @@ Errorhandler:
                         hexStringLength = 0
                 End Select
             Loop
+            sFirmwareLine.Close()
             'now close and reset the instrument
             sCommand = "F00200FD"
             ' Converts to 4 bytes: index 0 plus the three pairs after "F0". No reply is awaited.
@@ -594,7 +596,7 @@ Errorhandler:
     Private Function DisplayErrorMessage(ByVal index As Int32) As Int32
         If index = ErrorCodes.FIRMWARE_NOT_SUPPORTED Then
             MsgBox(FIRMWARE_VERSION_NOT_SUPPORTED_MESSAGE & " Version " & iFirmwareRev.ToString)
-        ElseIf iTemp < ErrorCodes.SUCCESS Then
+        ElseIf index < ErrorCodes.SUCCESS Then
             MsgBox(UNKNOWN_CRITICAL_ERROR_MESSAGE & " " & lastException.ToString)
             End
         Else
@@ -633,11 +635,13 @@ Errorhandler:
                 Else
                     sTemp = "There was a problem during firmware update."
                     MsgBox(sTemp)
+                    usbdevice.Disconnect()
                     Exit Sub
                 End If
             Else
                 sTemp = "Can't find new firmware file."
                 MsgBox(sTemp)
+                usbdevice.Disconnect()
                 Exit Sub
             End If
 
@@ -677,12 +681,14 @@ Errorhandler:
                 Else
                     sTemp = "There was a problem during ADC firmware update."
                     MsgBox(sTemp)
+                    usbdevice.Disconnect()
                     Exit Sub
                 End If
                 MsgBox(sTemp)
             Else
                 sTemp = "Can't find new firmware file."
                 MsgBox(sTemp)
+                usbdevice.Disconnect()
                 Exit Sub
             End If
             sTemp = "Press the button 5 times to return to LibUSB mode."
@@ -772,6 +778,7 @@ Errorhandler:
                 'good response save value.
 
             Else
+                sFirmwareLine.Close()
                 Return ERROR_LOAD_ADCUM_FIRMWARE_FAILED
 
             End If
@@ -787,6 +794,7 @@ Errorhandler:
 
                 Else
 
+                    sFirmwareLine.Close()
                     Return ERROR_LOAD_ADCUM_FIRMWARE_FAILED
 
                 End If
@@ -847,6 +855,7 @@ Errorhandler:
                         'good response save value.
 
                     Else
+                        sFirmwareLine.Close()
                         Return ERROR_LOAD_ADCUM_FIRMWARE_FAILED
                     End If
 
@@ -860,6 +869,7 @@ Errorhandler:
                 ' counts all lines after the first, not only data records.
                 lineCount += 1
             Loop
+            sFirmwareLine.Close()
             'reset unit.  Special command to reinitialize the ADUC while reseting it.
             lblStatus.Text = "Resetting ADUCM"
             lblStatus.Update()

@@ -25,52 +25,36 @@ Public Class FirmwareTests
 
     <Fact>
     Public Sub UpdateWritesBothFirmwareFilesIntoTheInstrument()
-        Dim folder As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
-        Directory.CreateDirectory(folder)
-        Dim info As New ProcessStartInfo("mono", """" & Path.Combine(here, "Di2008StandIn.exe") & """ """ & folder & """")
-        info.UseShellExecute = False
-        info.RedirectStandardInput = True
-        info.RedirectStandardOutput = True
-        Dim standIn As Process = Process.Start(info)
-        Dim previous As String = Environment.CurrentDirectory
-        ' The update reports its errors in message boxes: count and close them instead of waiting.
-        Dim messages As Integer = 0
-        Dim answer As EventHandler =
-            Sub(sender, e)
-                For Each box As Form In Application.OpenForms.Cast(Of Form)().ToArray()
-                    messages += 1
-                    box.Close()
-                Next
-            End Sub
-        AddHandler Application.Idle, answer
-        Try
-            Assert.StartsWith("DI-2008 stand-in plugged in as COM", standIn.StandardOutput.ReadLine())
-            ' Mono opens a port name such as COM7 in the working folder, where the stand-in links it.
-            Environment.CurrentDirectory = folder
-            Using form As New Calibration
-                Dim device As UsbConnection = ConnectFirst(form)
-                Assert.Equal(0, CallPrivate(form, "ProgramMicro2008", Path.Combine(here, "data", "DI2008.mot")))
-                device.Disconnect()
-                device = ConnectFirst(form)
-                Assert.Equal(0, CallPrivate(form, "ProgramADUCM808", Path.Combine(here, "data", "ADC.hex"), Calibration.ADUCM_NORMAL_MODE))
-                device.Disconnect()
-            End Using
-        Finally
-            RemoveHandler Application.Idle, answer
-            Environment.CurrentDirectory = previous
-            standIn.StandardInput.Close()
-            standIn.WaitForExit()
-        End Try
-        Assert.Equal(0, messages)
-        Dim main As Byte() = File.ReadAllBytes(Path.Combine(folder, "main.bin"))
-        For Each line As String In File.ReadAllLines(Path.Combine(here, "data", "DI2008.mot")).Where(Function(l) l.StartsWith("S3"))
-            AssertImageHolds(main, line.Substring(4, 8), line.Substring(12, line.Length - 14))
-        Next
-        Dim adc As Byte() = File.ReadAllBytes(Path.Combine(folder, "adc.bin"))
-        For Each line As String In File.ReadAllLines(Path.Combine(here, "data", "ADC.hex")).Where(Function(l) l.Substring(7, 2) = "00")
-            AssertImageHolds(adc, line.Substring(3, 4), line.Substring(9, line.Length - 11))
-        Next
-        Directory.Delete(folder, True)
+        Using standIn As New PluggedStandIn, form As New Calibration
+            Dim device As UsbConnection = ConnectFirst(form)
+            Assert.Equal(0, CallPrivate(form, "ProgramMicro2008", Path.Combine(here, "data", "DI2008.mot")))
+            device.Disconnect()
+            device = ConnectFirst(form)
+            Assert.Equal(0, CallPrivate(form, "ProgramADUCM808", Path.Combine(here, "data", "ADC.hex"), Calibration.ADUCM_NORMAL_MODE))
+            device.Disconnect()
+            Assert.Equal(0, standIn.Messages)
+            Dim main As Byte() = File.ReadAllBytes(Path.Combine(standIn.Folder, "main.bin"))
+            For Each line As String In File.ReadAllLines(Path.Combine(here, "data", "DI2008.mot")).Where(Function(l) l.StartsWith("S3"))
+                AssertImageHolds(main, line.Substring(4, 8), line.Substring(12, line.Length - 14))
+            Next
+            Dim adc As Byte() = File.ReadAllBytes(Path.Combine(standIn.Folder, "adc.bin"))
+            For Each line As String In File.ReadAllLines(Path.Combine(here, "data", "ADC.hex")).Where(Function(l) l.Substring(7, 2) = "00")
+                AssertImageHolds(adc, line.Substring(3, 4), line.Substring(9, line.Length - 11))
+            Next
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub UnacknowledgedLineFailsTheMainFirmwareUpdate()
+        Using standIn As New PluggedStandIn, form As New Calibration
+            ' The instrument does not acknowledge a record whose checksum (its last byte) is wrong.
+            Dim firmware As String = Path.Combine(standIn.Folder, "bad.mot")
+            File.WriteAllLines(firmware, {"S00900004449323030389F", "S31500000000000102030405060708090A0B0C0D0E0F73", "S70500000000FA"})
+            Dim device As UsbConnection = ConnectFirst(form)
+            Assert.Equal(-1, CallPrivate(form, "ProgramMicro2008", firmware))
+            device.Disconnect()
+            Assert.Equal(1, standIn.Messages)
+        End Using
     End Sub
 
     <Fact>
