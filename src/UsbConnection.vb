@@ -112,12 +112,12 @@ Public Class UsbConnection
     End Property
 
     ''' <summary>
-    ''' Returns the requested size rather than the count SerialPort.Read reports. Any exception,
-    ''' including a read timeout, yields -1.
+    ''' Returns the count SerialPort.Read reports, which can be less than the requested size. Any
+    ''' exception, including a read timeout, yields -1.
     ''' </summary>
     Public Function Read(ByVal buffer() As Byte, ByVal offset As Integer, ByVal size As Integer) As Integer Implements IConnectionIO.Read
         Try
-            Me._SerialPort.Read(buffer, offset, size)
+            size = Me._SerialPort.Read(buffer, offset, size)
         Catch ex As Exception
             size = -1
         End Try
