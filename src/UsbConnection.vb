@@ -43,14 +43,14 @@ Public Class UsbConnection
             If Me._SerialPort.ReadTimeout = SerialPort.InfiniteTimeout Then
                 Return 0
             Else
-                Return CInt(Me._SerialPort.ReadTimeout)
+                Return Me._SerialPort.ReadTimeout
             End If
         End Get
         Set(ByVal value As Integer)
             If value = 0 Then
                 Me._SerialPort.ReadTimeout = SerialPort.InfiniteTimeout
             ElseIf value > 0 Then
-                Me._SerialPort.ReadTimeout = CInt(value)
+                Me._SerialPort.ReadTimeout = value
             End If
         End Set
     End Property
@@ -64,14 +64,14 @@ Public Class UsbConnection
             If Me._SerialPort.WriteTimeout = SerialPort.InfiniteTimeout Then
                 Return 0
             Else
-                Return CInt(Me._SerialPort.WriteTimeout)
+                Return Me._SerialPort.WriteTimeout
             End If
         End Get
         Set(ByVal value As Integer)
             If value = 0 Then
                 Me._SerialPort.WriteTimeout = SerialPort.InfiniteTimeout
             ElseIf value > 0 Then
-                Me._SerialPort.WriteTimeout = CInt(value)
+                Me._SerialPort.WriteTimeout = value
             End If
         End Set
     End Property
