@@ -62,7 +62,6 @@ Public NotInheritable Class Discovery
         Dim port As Integer
         Dim device As String
         Dim connection As UsbConnection
-        Dim portstring As String
         Dim digitIndex As Integer
         Dim productStr As String
 
@@ -90,7 +89,7 @@ Public NotInheritable Class Discovery
                 device = CStr(regKeyConnected.GetValue(port.ToString))
                 ' String.Contains is case-sensitive regardless of Option Compare, so the entry
                 ' is upper-cased first.
-                If device.ToUpper().Contains("VID_0683") Then
+                If device.ToUpper().Contains(UsbConnection.VID_Pribero_S) Then
                     'We found the PRIBERO VID, now check for empty device strings or invalid data.
                     If device.Length < 21 Then
                         'An invalid device string was found.
@@ -104,7 +103,7 @@ Public NotInheritable Class Discovery
                         Try
                             ' For example, an entry holding PID_1450 yields the four
                             ' characters 1450, which parse as hex to 5200 and select DI-145.
-                            pid = CInt(UInt32.Parse(device.Substring(digitIndex, 4), Globalization.NumberStyles.HexNumber))
+                            pid = CInt(UInt32.Parse(productStr, Globalization.NumberStyles.HexNumber))
                         Catch ex As Exception
                             Continue For
                         End Try
