@@ -176,10 +176,6 @@ Friend Class Calibration
 
     Public Const CALIBRATION_REV As String = "1.05"
     Public Const ADUCM_ID As String = "070E"
-    ''' <summary>
-    ''' The data-line builder writes "57" as a literal, so changing this constant does not change
-    ''' data lines.
-    ''' </summary>
     Public Const WRITE_CHARACTER As String = "57"
     Public Const ERASE_CHARACTER As String = "45"
     Public Const RESET_CHARACTER As String = "52"
@@ -227,7 +223,6 @@ Friend Class Calibration
     '-----------------------------------------------------------------------------------------------------------------------
     Private Sub Calibration_FormClosing(sender As Object, e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         'this code is executed whenever user closes the application
-        Dim bIsAlive As Boolean
         Try
         Catch Ex As Exception
         End Try
@@ -272,15 +267,11 @@ Friend Class Calibration
             Dim sNewCommand As String = sCommand.Trim()
             Dim bResponseReceived As Boolean = False
             Dim deviceBytes() As Byte = System.Text.Encoding.ASCII.GetBytes(sCommand)
-            Dim iBytesRead As Integer
             Dim iTotalbytes As Integer
             Dim sw As New Stopwatch
             Const TIMEOUT_LIMIT As Int32 = 20000
-            Dim iCommandResponse As Int32
-            Dim sHexStringResponse As String
 
             'strip off the RS232 channel from the command up to, and incuding the first chr(0)
-            iCommandResponse = 0
             'clear out return buffer in case a new byte array has been passed.
             Array.Clear(ReturnValue, 0, ReturnValue.Length)
 
@@ -299,7 +290,7 @@ Friend Class Calibration
                 'when 5 ms has elapsed check for a response.
                 If ConnectedDevice.Available > 0 Then
                     'when the device connection has data add one byte to the response string
-                    iBytesRead = ConnectedDevice.Read(deviceBuffer, 0, 1)
+                    ConnectedDevice.Read(deviceBuffer, 0, 1)
                     _sTemp += System.Text.Encoding.ASCII.GetString(deviceBuffer, 0, 1)
                     ' Option Compare Text makes this and the prefix test below case-insensitive. A
                     ' mismatching byte clears the partial match and is itself dropped, so matching
@@ -307,24 +298,19 @@ Friend Class Calibration
                     If _sTemp = sNewCommand Then
                         bResponseReceived = True
                     End If
-                    'reset iTotalBytes if _sTemp = sNewCommand so we know where the response to _sTemp starts.
+                    'clear _sTemp once it stops matching sNewCommand so we know where the response starts.
                     For iI = 0 To Len(_sTemp) - 1
-                        sHexStringResponse = _sTemp.Substring(0)
                         sTemp = _sTemp
-                        iTotalbytes = Len(_sTemp)
-                        sHexStringResponse = sNewCommand.Substring(0, 1)
-                        If _sTemp.Substring(0) <> sNewCommand.Substring(0, Len(_sTemp)) Then
+                        If _sTemp <> sNewCommand.Substring(0, Len(_sTemp)) Then
                             'only reset the _sTemp string of the first letter of the command doesn't match.
                             _sTemp = ""
                         Else
                             'the first letter of _sTemp and the command matched so test for more bytes.  We have a response.
-                            _sTemp = _sTemp
                         End If
                     Next
                 End If
             Loop
             'wait for known number of characters in command return string.  The command response seems to have some latency.
-            iCommandResponse = sw.ElapsedMilliseconds
             Sleep(50)
             'after we get the string we are looking for wait for any trailing bytes to trickle in then flush the buffer.  This should help maximise throughput.
             If ConnectedDevice.Available > 0 Then
@@ -336,11 +322,11 @@ Friend Class Calibration
                 Buffer.BlockCopy(deviceBuffer, 0, ReturnValue, 0, iTotalbytes)
             End If
             ' Returns 0 whether or not the echo arrived within 20 s; only an exception gives -1.
-            SendCommand = 0
+            SendCommand = ErrorCodes.SUCCESS
             Exit Function
         Catch ex As Exception
-            MsgBox(ex.Message.ToString)
-            SendCommand = -1
+            MsgBox(ex.Message)
+            SendCommand = ErrorCodes.UNSPECIFIED_ERROR
             Exit Function
         End Try
     End Function
@@ -378,7 +364,7 @@ Friend Class Calibration
             'when 5 ms has elapsed check for a response.
             If ConnectedDevice.Available > 0 Then
                 'when the device connection has data add one byte to the response string
-                Dim iBytesRead As Integer = ConnectedDevice.Read(deviceBuffer, 0, 1)
+                ConnectedDevice.Read(deviceBuffer, 0, 1)
                 ' Any byte other than 6 or 7, such as an echo of the command, is read and dropped.
                 _sTemp = System.Text.Encoding.ASCII.GetString(deviceBuffer, 0, 1)
                 If _sTemp = ACK_CHARACTER_GOOD Then
@@ -409,7 +395,6 @@ Friend Class Calibration
         End If
         Exit Function
 Errorhandler:
-        Dim errorString As String = Err.Description
         SendADUCMFirmware = -1
     End Function
     'converts Motorola S-record format to binary format
@@ -425,7 +410,6 @@ Errorhandler:
         'myByteArray(n-3) is the checksum.
 
         Try
-            Dim iLength As Object = 0
             Dim I As Object = 0
             Dim sTempString As String = ""
             ' Len gives 0 for Nothing, so a missing line also returns -2. The 100-character limit
@@ -465,11 +449,11 @@ Errorhandler:
             Dim iCommandResponse As Int32 = 0
             ' The received byte also goes through Chr before comparing, so both sides are mapped
             ' by the same code page.
-            Dim Char6 As String = Chr(&HFC)                    'ACK for Cypress EZ USB
+            Dim ACK_CHARACTER As String = Chr(&HFC)                    'ACK for Cypress EZ USB
             Dim sCommandString As String = Chr(0)   'command placeholder of length 1 containing first command byte
             'Programming time varables
             Dim sw As New Stopwatch
-            Dim sHexStringResponse As String
+            Dim sRecordType As String
             Dim bResponseReceived As Boolean
 
 
@@ -498,8 +482,8 @@ Errorhandler:
                 End If
                 ' A line shorter than two characters, such as a blank line, throws here and ends
                 ' the whole update with -1.
-                sHexStringResponse = sFirmwareString.Substring(0, 2)
-                Select Case sHexStringResponse
+                sRecordType = sFirmwareString.Substring(0, 2)
+                Select Case sRecordType
                     Case "S3"
                         'this data lineds are the only ones we handle
                         sCommand = sFirmwareString
@@ -517,10 +501,10 @@ Errorhandler:
                         Do Until bResponseReceived = True Or sw.ElapsedMilliseconds >= 1000
                             If usbdevice.Available > 0 Then
                                 'when the device connection has data read one byte of the response
-                                Dim iBytesRead As Integer = usbdevice.Read(deviceBuffer, 0, 1)
+                                usbdevice.Read(deviceBuffer, 0, 1)
                                 _sTemp = Chr(deviceBuffer(0))
                                 'the line is acknowledged when the ACK byte arrives.
-                                If _sTemp = Char6 Then
+                                If _sTemp = ACK_CHARACTER Then
                                     bResponseReceived = True
                                     iCommandResponse = 6
                                 End If
@@ -532,7 +516,7 @@ Errorhandler:
                             iCommandResponse = 7
                             MsgBox("Error programming part in line# " & lineCount.ToString)
                             sFirmwareLine.Close()
-                            Return -1
+                            Return ErrorCodes.UNSPECIFIED_ERROR
                         End If
                         ' Only S3 lines are counted; the error message shows the count before this
                         ' increment, so the first data line is reported as 0.
@@ -555,11 +539,10 @@ Errorhandler:
             hexStringLength = ConvertSMOTtoByte(deviceBytes, sCommand)
             deviceBytes(0) = &HF0    'reset command
             usbdevice.Write(deviceBytes, 0, hexStringLength)
-            ProgramMicro2008 = 0
+            ProgramMicro2008 = ErrorCodes.SUCCESS
             Exit Function
         Catch ex As Exception
-            Dim errorString As String = Err.Description
-            ProgramMicro2008 = -1
+            ProgramMicro2008 = ErrorCodes.UNSPECIFIED_ERROR
         End Try
     End Function
     Private Function GetHardwareID(ByVal HardwareID As List(Of String)) As Int32
@@ -611,8 +594,7 @@ Errorhandler:
             Try
                 'Connect to first device if exists.
                 Dim devices() As IConnection = Discovery.DiscoverUsb
-                Dim firstDevice As UsbConnection = CType(devices(0), UsbConnection)
-                usbdevice = firstDevice
+                usbdevice = CType(devices(0), UsbConnection)
                 usbdevice.Connect()
             Catch ex As Exception
                 iTemp = ErrorCodes.UNSPECIFIED_ERROR
@@ -658,8 +640,7 @@ Errorhandler:
             Try
                 'Connect to first device if exists.
                 Dim devices() As IConnection = Discovery.DiscoverUsb
-                Dim firstDevice As UsbConnection = CType(devices(0), UsbConnection)
-                usbdevice = firstDevice
+                usbdevice = CType(devices(0), UsbConnection)
                 usbdevice.Connect()
             Catch ex As Exception
                 iTemp = ErrorCodes.UNSPECIFIED_ERROR
@@ -819,7 +800,7 @@ Errorhandler:
                     'save the load offset of the record
                     iAddressOffset = System.Convert.ToUInt32(sFirmwareString.Substring(HEX_lOAD_OFFSET_INDEX, 4), 16)
                     'build command string to load one line of intel hex firmware file
-                    sHexDataLine = ADUCM_ID & iRecordLength.ToString("X2") & "570000" & sFirmwareString.Substring(HEX_lOAD_OFFSET_INDEX, 4) & sFirmwareString.Substring(HEX_DATA_START_INDEX, iDataLength)
+                    sHexDataLine = ADUCM_ID & iRecordLength.ToString("X2") & WRITE_CHARACTER & "0000" & sFirmwareString.Substring(HEX_lOAD_OFFSET_INDEX, 4) & sFirmwareString.Substring(HEX_DATA_START_INDEX, iDataLength)
                     ' Index 4 skips the four hex characters of ADUCM_ID, which are left out of the
                     ' checksum.
                     iIndex = 4
@@ -833,7 +814,7 @@ Errorhandler:
                         sHexString = sHexDataLine.Substring(iIndex, 2)
                         ' The UInt32 sum cannot overflow at these lengths. A low byte of 3C hex
                         ' gives a checksum of 256 - 60 = 196, sent as C4.
-                        iCheckSum = iCheckSum + System.Convert.ToUInt32((sHexDataLine.Substring(iIndex, 2)), 16)
+                        iCheckSum = iCheckSum + System.Convert.ToUInt32(sHexString, 16)
                         iIndex += 2
                     Next
                     'calculate checksum as the two's complement of the least significant byte of the sum
@@ -891,13 +872,12 @@ Errorhandler:
             ' Returns 0 once the EOF record is reached, without checking the initaducm and clrcal
             ' replies. ERROR_LOAD_ADCUM_FIRMWARE_FAILED means a setup or data command was refused;
             ' -1 means an exception, with its message left in lblStatus.
-            ProgramADUCM808 = 0
+            ProgramADUCM808 = ErrorCodes.SUCCESS
             Exit Function
         Catch ex As Exception
-            Dim sTest As String = ex.Message
             lblStatus.Text = ex.Message
             lblStatus.Update()
-            ProgramADUCM808 = -1
+            ProgramADUCM808 = ErrorCodes.UNSPECIFIED_ERROR
         End Try
     End Function
 End Class
