@@ -446,7 +446,6 @@ Errorhandler:
             Dim lineCount As Int32 = 0
             Dim sFirmwareString As String 'holds the current line of firmware from the open file
             ReDim deviceBytes(100)
-            Dim iCommandResponse As Int32 = 0
             ' The received byte also goes through Chr before comparing, so both sides are mapped
             ' by the same code page.
             Dim ACK_CHARACTER As String = Chr(&HFC)                    'ACK for Cypress EZ USB
@@ -506,14 +505,12 @@ Errorhandler:
                                 'the line is acknowledged when the ACK byte arrives.
                                 If _sTemp = ACK_CHARACTER Then
                                     bResponseReceived = True
-                                    iCommandResponse = 6
                                 End If
                             End If
                         Loop
                         sw.Stop()
                         ' A missing acknowledgement shows a message and stops the update.
                         If bResponseReceived = False Then
-                            iCommandResponse = 7
                             MsgBox("Error programming part in line# " & lineCount.ToString)
                             sFirmwareLine.Close()
                             Return ErrorCodes.UNSPECIFIED_ERROR
